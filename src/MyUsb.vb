@@ -12,6 +12,8 @@ Module MyUsb
     Public Const OK As Short = 0 ' 通信成功
     Public Const NG As Short = 1 ' 通信失敗
 
+    Public hUSB As Integer
+
     Function USBopen(ByRef targadr As Integer, ByRef hndl As Integer) As Short
         Dim ret As Integer
 

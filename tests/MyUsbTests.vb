@@ -15,7 +15,7 @@ Public Class MyUsbTests
         Dim closer As New Timer With {.Interval = 100}
         AddHandler closer.Tick,
             Sub()
-                For Each box As Form In Application.OpenForms.Cast(Of Form).ToList()
+                For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList()
                     ' Mono's message box keeps its text in this field.
                     shown.Add(CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box)))
                     box.Close()

@@ -7,5 +7,9 @@ Namespace My
         
         Public Sub New()
         End Sub
+
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.USBdownload1.Form1
+        End Sub
     End Class
 End Namespace

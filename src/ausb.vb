@@ -13,7 +13,7 @@ Module ausb
 	Public Declare Function ausb_end Lib "ausb.dll" () As Integer
 	Public Declare Function ausb_write32 Lib "ausb.dll" Alias "ausb_write" (ByVal lnghDev As Integer, ByVal lngpWrtBuffer As Integer, ByVal lngCnt As Integer) As Integer
 
-	Public Declare Function ausb_read32 Lib "ausb.dll" Alias "ausb_read" (ByVal lnghDev As Integer, ByRef lngpRdBuffer As Integer, ByVal lngCnt As Integer, ByRef lngRdCnt As Integer) As Integer
+	Public Declare Function ausb_read32 Lib "ausb.dll" Alias "ausb_read" (ByVal lnghDev As Integer, ByVal lngpRdBuffer As Integer, ByVal lngCnt As Integer, ByRef lngRdCnt As Integer) As Integer
 
 	Public Declare Function ausb_clear Lib "ausb.dll" (ByVal lnghDev As Integer) As Integer
 	Public Declare Function ausb_trigger Lib "ausb.dll" (ByVal lnghDev As Integer) As Integer
@@ -31,7 +31,8 @@ Module ausb
 
 	''' <summary>
 	''' MulDiv(n, 1, 1) returns n. With the byte passed ByRef, n is the pointer the call receives,
-	''' so the result is used as the buffer address.
+	''' so the result is used as the buffer address. Callers pin the array first, so that the address
+	''' stays valid until the driver call has returned.
 	''' </summary>
 	Public Declare Function VB_GetAddress Lib "kernel32" Alias "MulDiv" (ByRef bytNum As Byte, ByVal lngone As Integer, ByVal lngone_ As Integer) As Integer
 	Public Declare Sub mSecSleep Lib "kernel32" Alias "Sleep" (ByVal lngmSec As Integer)
@@ -52,8 +53,10 @@ Module ausb
 		For i = 0 To lngCnt - 1
 			bytTrmDt(i) = Asc(Mid(strCmd, i + 1, 1))
 		Next 
+		Dim pin As GCHandle = GCHandle.Alloc(bytTrmDt, GCHandleType.Pinned)
 		lngAdr = VB_GetAddress(bytTrmDt(0), 1, 1)
 		lngRet = ausb_write32(lnghDev, lngAdr, lngCnt)
+		pin.Free()
 		ausb_write = lngRet
 	End Function
 
@@ -66,12 +69,14 @@ Module ausb
 		' the driver.
 		Dim bytRdDt(lngCnt + 1) As Byte
 
+		Dim pin As GCHandle = GCHandle.Alloc(bytRdDt, GCHandleType.Pinned)
 		lngAdr = VB_GetAddress(bytRdDt(0), 1, 1)
 		lngRet = ausb_read32(lnghDev, lngAdr, lngCnt, lngRdCnt)
+		pin.Free()
 		' A nonzero status leaves strReadDt empty.
 		strReadDt = ""
 		If lngRet = 0 Then
-			For i = 0 To lngRdCnt
+			For i = 0 To lngRdCnt - 1
 				strReadDt = strReadDt & Chr(bytRdDt(i))
 			Next 
 		End If
@@ -85,8 +90,10 @@ Module ausb
 
 		' The caller sizes bytMyid, and it needs at least one element. lngRdCnt goes in by value,
 		' so only lngCnt comes back.
+		Dim pin As GCHandle = GCHandle.Alloc(bytMyid, GCHandleType.Pinned)
 		lngAdr = VB_GetAddress(bytMyid(0), 1, 1)
 		lngRet = ausb_idscan32(lngRdCnt, lngAdr, lngCnt)
+		pin.Free()
 		ausb_idscan = lngRet
 	End Function
 
@@ -97,9 +104,13 @@ Module ausb
 		Dim lngAdrB As Integer
 
 		' Both arrays need at least one element; bytRdDt receives the reply.
+		Dim pinA As GCHandle = GCHandle.Alloc(bytDt, GCHandleType.Pinned)
+		Dim pinB As GCHandle = GCHandle.Alloc(bytRdDt, GCHandleType.Pinned)
 		lngAdrA = VB_GetAddress(bytDt(0), 1, 1)
 		lngAdrB = VB_GetAddress(bytRdDt(0), 1, 1)
 		lngRet = ausb_cntwrt32(lnghDev, lngAdrA, lngCnt, lngAdrB)
+		pinA.Free()
+		pinB.Free()
 		ausb_cntwrt = lngRet
 	End Function
 
@@ -116,8 +127,10 @@ Module ausb
 		For i = 0 To lngCnt - 1
 			bytTrmDt(i) = Asc(Mid(strCmd, i + 1, 1))
 		Next 
+		Dim pin As GCHandle = GCHandle.Alloc(bytTrmDt, GCHandleType.Pinned)
 		lngAdr = VB_GetAddress(bytTrmDt(0), 1, 1)
 		lngRet = ausb_dlwrite32(lnghDev, lngAdr, lngCnt)
+		pin.Free()
 		ausb_dlwrite = lngRet
 	End Function
 End Module

@@ -22,7 +22,7 @@ Module ausb
 	Public Declare Function ausb_local Lib "ausb.dll" (ByVal lnghDev As Integer) As Integer
 	Public Declare Function ausb_llo Lib "ausb.dll" (ByVal lnghDev As Integer) As Integer
 	Public Declare Function ausb_idscan32 Lib "ausb.dll" Alias "ausb_idscan" (ByVal lngRdCnt As Integer, ByVal lngpBuffer As Integer, ByRef lngCnt As Integer) As Integer
-	Public Declare Function ausb_cntwrt32 Lib "ausb.dll" Alias "ausb_cntwrt" (ByVal lnghDev As Integer, ByVal lngpBuffer As Integer, ByVal lngRdCnt As Integer, ByVal p3 As Integer) As Integer
+	Public Declare Function ausb_cntwrt32 Lib "ausb.dll" Alias "ausb_cntwrt" (ByVal lnghDev As Integer, ByVal lngpBuffer As Integer, ByVal lngRdCnt As Integer, ByVal lngpRdBuffer As Integer) As Integer
 	Public Declare Function ausb_dlstart Lib "ausb.dll" (ByVal lngTmout As Integer) As Integer
 	Public Declare Function ausb_dlopen Lib "ausb.dll" (ByRef lnghDev As Integer, ByVal lngMyNo As Integer) As Integer
 	Public Declare Function ausb_dlclose Lib "ausb.dll" (ByVal lnghDev As Integer) As Integer

@@ -26,7 +26,7 @@ Module MyUsb
         ' 
         ' return = 0:正常終了
         ret = ausb_dlstart(3)
-        If ret <> 0 Then
+        If ret <> AUSB_OK Then
             MsgBox(My.Resources.MSG_USBERR_INIT, MsgBoxStyle.Exclamation)
         Else
             ' デバイスを識別番号で開く関数
@@ -34,7 +34,7 @@ Module MyUsb
             ' 出力:hUSB
             ' return = 0:正常終了
             ret = ausb_dlopen(hUSB, targadr)
-            If ret <> 0 Then
+            If ret <> AUSB_OK Then
                 MsgBox(My.Resources.MSG_USBERR_NOTFOUND, MsgBoxStyle.Exclamation)
             Else
                 USBopen = OK
@@ -64,10 +64,9 @@ Module MyUsb
 
         ' Returned unchanged when no request is sent or the transfer fails.
         rdata = &H63
-        ret = 1
-        ' Starts as NG (1). An unknown request code keeps it, so nothing is sent and NG is
-        ' returned.
-        sendRequest = 1
+        ret = NG
+        ' Starts as NG. An unknown request code keeps it, so nothing is sent and NG is returned.
+        sendRequest = NG
         Select Case x
         Case REQ_START_DOWNLOAD
             ' リクエストタイプ
@@ -109,7 +108,7 @@ Module MyUsb
             Else
                 'ログ表示（エラーコード）
                 DispBinaryString(readData, nlength)
-                sendRequest = 1
+                sendRequest = NG
             End If
         End If
         '結果

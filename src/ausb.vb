@@ -75,7 +75,7 @@ Module ausb
 		pin.Free()
 		' A nonzero status leaves strReadDt empty.
 		strReadDt = ""
-		If lngRet = 0 Then
+		If lngRet = AUSB_OK Then
 			For i = 0 To lngRdCnt - 1
 				strReadDt = strReadDt & Chr(bytRdDt(i))
 			Next 

@@ -75,9 +75,8 @@ Module MyUsb
             nvalue = 0
             nindex = 0
             nlength = &H1
-            ' FALSE converts to 0 (OK) under Option Strict Off, which marks the request as one to
-            ' send.
-            sendRequest = FALSE
+            ' OK marks the request as one to send.
+            sendRequest = OK
         Case REQ_CHECK_DOWNLOAD
             ' リクエストタイプ
             reqtype = &HC1
@@ -85,10 +84,10 @@ Module MyUsb
             nvalue = 0
             nindex = 0
             nlength = &H1
-            sendRequest = FALSE
+            sendRequest = OK
         End Select
 
-        If sendRequest = FALSE Then
+        If sendRequest = OK Then
             'Setupデータの作成
             setupData(0) = reqtype
             setupData(1) = request
@@ -111,9 +110,6 @@ Module MyUsb
                 sendRequest = NG
             End If
         End If
-        '結果
-        sendRequest = sendRequest
-
 
     End Function
     Public Sub String2Byte(ByRef charStr As String, ByRef byteStr() As Byte)

@@ -49,7 +49,6 @@ Module comm_mylib
 	End Function
 
 	Public Function StopWatchStop(ByRef getTime As Integer) As Short
-		Dim crrTime As Integer
 		Dim getTimer As Short
 		Dim anstime As Integer
 

@@ -51,7 +51,7 @@ Module MyUsb
         Call ausb_dlend()
     End Sub
 
-    Public Function sendRequest(ByRef x As Short, ByRef rdata As Byte) As Short
+    Public Function sendRequest(ByRef command As Short, ByRef rdata As Byte) As Short
         Dim reqtype As Byte
         Dim request As Byte
         Dim ret As Short
@@ -67,7 +67,7 @@ Module MyUsb
         ret = NG
         ' Starts as NG. An unknown request code keeps it, so nothing is sent and NG is returned.
         sendRequest = NG
-        Select Case x
+        Select Case command
         Case REQ_START_DOWNLOAD
             ' リクエストタイプ
             reqtype = &HC1
